@@ -287,6 +287,8 @@ Partial Public Class Inventory_Forecast
             strSql = "INSERT INTO Zenvovex_ConfigEstimateDate(startdate,enddate,avgperhead,EstimateDate)" & _
                      "VALUES(" & FormatDate(sDate) & "," & FormatDate(eDate) & "," & avgPerHead & "," & FormatDate(Now.Date) & ");"
             objDB.sqlExecute(strSql, objCnn)
+            ' The config row exists only now, so the two figures averagePerHead stores are written again.
+            averagePerHead(sDate, eDate)
 
             date_bystartmonth.InnerHtml = ShowDropDownListDate("date_stratmonth", "font_large_black", 2, sDate.Day, sDate.Month, sDate.Year, 1, 1, True, False, True, True)
             date_byendmonth.InnerHtml = ShowDropDownListDate("date_endmonth", "font_large_black", 2, eDate.Day, eDate.Month, eDate.Year, 1, 1, True, False, True, True)
