@@ -14,7 +14,7 @@ Public Class ForecastTests
             Assert.Equal(1L, Scalar("SELECT COUNT(*) FROM information_schema.tables WHERE table_schema=DATABASE() AND table_name=@p0", table))
         Next
         Dim groups As String = Regex.Match(html, "<select name=""ddlProductGroup"".*?</select>", RegexOptions.Singleline).Value
-        Assert.Equal({"-1", "3", "4", "6"}, Regex.Matches(groups, "value=""([^""]*)""").Cast(Of Match).Select(Function(m) m.Groups(1).Value))
+        Assert.Equal({"-1", "3", "4", "6"}, OptionValues(groups))
         Assert.Contains(">--แสดงทั้งหมด--<", groups)
         Assert.Contains("D:เครื่องดื่ม", groups)
         Assert.Equal({"A01", "A02", "A04", "B01"}, Codes(html))
@@ -89,8 +89,7 @@ Public Class ForecastTests
     <Fact>
     Public Sub GroupAndDepartmentListsFilterTheGrid()
         Dim html As String = PostBack("Forecast.aspx", Seed(), "__EVENTTARGET", "ddlProductGroup", "ddlProductGroup", "3")
-        Dim depts As String = Regex.Match(html, "<select name=""ddlProductDept"".*?</select>", RegexOptions.Singleline).Value
-        Assert.Equal({"-1", "10", "11"}, Regex.Matches(depts, "value=""([^""]*)""").Cast(Of Match).Select(Function(m) m.Groups(1).Value))
+        Assert.Equal({"-1", "10", "11"}, OptionValues(Regex.Match(html, "<select name=""ddlProductDept"".*?</select>", RegexOptions.Singleline).Value))
         Assert.Equal({"A01", "A02", "A04"}, Codes(html))
 
         Assert.Equal({"A02"}, Codes(PostBack("Forecast.aspx", html, "__EVENTTARGET", "ddlProductDept", "ddlProductDept", "11")))
@@ -112,8 +111,8 @@ Public Class ForecastTests
         Assert.Contains("value=""12.50""", html)
     End Sub
 
-    Private Shared Function Rows(ByVal sql As String) As IEnumerable(Of String)
-        Return Query(sql).Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString).ToList
+    Private Shared Function OptionValues(ByVal list As String) As IEnumerable(Of String)
+        Return Regex.Matches(list, "value=""([^""]*)""").Cast(Of Match).Select(Function(m) m.Groups(1).Value).ToList
     End Function
 
     ''' <summary>The product codes in the grid, in code order.</summary>

@@ -16,7 +16,7 @@ Public Class ProductSettingTests
         ' Untick product 100 and tick 101 and 102.
         html = PostBack("ProductSetting.aspx", html, "cblProduct$0", Nothing, "cblProduct$1", "101", "cblProduct$3", "102", "btnSave", "บันทึก")
 
-        Assert.Equal({"11:101", "20:102"}, Query("SELECT CONCAT(ProductDeptID,':',ProductId) FROM Zenvovex_ProductSetting ORDER BY ProductId").Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString))
+        Assert.Equal({"11:101", "20:102"}, Rows("SELECT CONCAT(ProductDeptID,':',ProductId) FROM Zenvovex_ProductSetting ORDER BY ProductId"))
         Assert.Matches("checked=""checked"" value=""101""", html)
         Assert.DoesNotMatch("checked=""checked"" value=""100""", html)
     End Sub

@@ -39,8 +39,7 @@ Public Module Site
             form(Attr(list.Value, "name")) = Attr(chosen.Value, "value")
         Next
         For i As Integer = 0 To fields.Length - 1 Step 2
-            form.Remove(fields(i))
-            If fields(i + 1) IsNot Nothing Then form(fields(i)) = fields(i + 1)
+            If fields(i + 1) Is Nothing Then form.Remove(fields(i)) Else form(fields(i)) = fields(i + 1)
         Next
         Using client As New WebClient With {.Encoding = Encoding.UTF8}
             Return Encoding.UTF8.GetString(client.UploadValues(Url & page, form))
@@ -67,6 +66,11 @@ Public Module Site
                 Return dt
             End Using
         End Using
+    End Function
+
+    ''' <summary>The first column of each row that sql returns, as text.</summary>
+    Public Function Rows(ByVal sql As String) As IEnumerable(Of String)
+        Return Query(sql).Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString).ToList
     End Function
 
     Public Function Scalar(ByVal sql As String, ByVal ParamArray values() As Object) As Object
