@@ -42,8 +42,8 @@ Partial Public Class Inventory_Forecast
         Dim customer As Decimal = 0D
         Dim estimateRatio As Decimal
 
-        ' A non-numeric average per head is treated as 0. Non-numeric sale or customer input ends
-        ' the run with nothing saved.
+        ' A non-numeric average per head is treated as 0. Non-numeric sale or customer input, or an
+        ' average of 0 when customers are derived from the sale, ends the run with nothing saved.
         If IsNumeric(txtAvgHead.Text) Then avgPerHead = CDec(txtAvgHead.Text)
 
         If IsNumeric(txtEstimateSale.Text) Then
@@ -59,6 +59,7 @@ Partial Public Class Inventory_Forecast
         Select Case actionBy
             Case 1 'คำนวณค่าลูกค้าก่อน
                 ' E.g. sale 50000 at 250 per head gives 200 customers.
+                If avgPerHead = 0 Then Exit Sub
                 customer = estimateSale / avgPerHead
             Case 2 'คำนวณยอดขายก่อน
                 ' E.g. 200 customers at 250 per head gives 50000.
@@ -155,7 +156,7 @@ Partial Public Class Inventory_Forecast
 
     ''' <summary>
     ''' Fills the period pickers, inputs and the sale/count label from the config row. The forecast
-    ''' button is enabled only when a config row exists.
+    ''' buttons are enabled only when a config row exists.
     ''' </summary>
     Public Sub getConfigData()
         Dim dt As New DataTable
@@ -171,6 +172,7 @@ Partial Public Class Inventory_Forecast
             txtEstimateSale.Text = Format(dt.Rows(0)("EstimateSale"), "###0")
             txtCutomerNo.Text = Format(dt.Rows(0)("Customer"), "###0")
             btnForcash.Enabled = True
+            btnForecastByCustomer.Enabled = True
 
             ' Shows the two figures averagePerHead divides, so staff can see how the average was
             ' reached.
@@ -179,12 +181,13 @@ Partial Public Class Inventory_Forecast
         Else
             ' With no saved period, the pickers default to a start two months back and an end in
             ' the current month.
-            date_bystartmonth.InnerHtml = ShowDropDownListDate("date_stratmonth", "font_large_black", 2, Now.Day, Now.AddMonths(-2).Month, Now.Year, 1, 1, True, False, True, True)
+            date_bystartmonth.InnerHtml = ShowDropDownListDate("date_stratmonth", "font_large_black", 2, Now.Day, Now.AddMonths(-2).Month, Now.AddMonths(-2).Year, 1, 1, True, False, True, True)
             date_byendmonth.InnerHtml = ShowDropDownListDate("date_endmonth", "font_large_black", 2, Now.Day, Now.Month, Now.Year, 1, 1, True, False, True, True)
             txtAvgHead.Text = Format(0, "###0")
             txtEstimateSale.Text = Format(0, "###0")
             txtCutomerNo.Text = Format(0, "###0")
             btnForcash.Enabled = False
+            btnForecastByCustomer.Enabled = False
 
             lbAvgHead.Text = "( " & Format(0, "###0") & "/" & _
                                     Format(0, "###0") & " )"
@@ -343,12 +346,13 @@ Partial Public Class Inventory_Forecast
         End If
 
 
+        ' Rounded to a whole number, e.g. 90000 over 360 gives 250. With no counted sales this
+        ' throws before anything is stored, so the saved period keeps its figures.
+        avgPerHead = CDec(Format(totalSale / custom, "###0"))
+
         ' Stored so the label and the ratio step in estimateSaleData can use them later.
         strSql = "UPDATE Zenvovex_ConfigEstimateDate SET CountCustomerByProduct=" & custom & ",TotalSaleByProduct=" & totalSale & ";"
         objDB.sqlExecute(strSql, objCnn)
-
-        ' Rounded to a whole number, e.g. 90000 over 360 gives 250.
-        avgPerHead = CDec(Format(totalSale / custom, "###0"))
 
 
         Return avgPerHead
@@ -446,7 +450,8 @@ Partial Public Class Inventory_Forecast
 
             getForcash(ddlProductDept.SelectedValue)
         Catch ex As Exception
-
+            ' E.g. a ratio that is not a number: nothing is saved, and the user is told.
+            Page.ClientScript.RegisterStartupScript(Me.GetType(), "KEY", "alert('บันทึกอัตราส่วนไม่สำเร็จ');", True)
         End Try
     End Sub
 
@@ -576,7 +581,7 @@ Partial Public Class Inventory_Forecast
 
     Protected Sub btnProductSetting_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnProductSetting.Click
         Dim script As String = ""
-        script = "window.open('ProductSetting.aspx', '', 'width=800,height=600,toolbar=0,location=0,directories=0,status=0,menuBar=0,scrollBars=1,resizable=1' ); newWindow.focus()"
+        script = "var newWindow = window.open('ProductSetting.aspx', '', 'width=800,height=600,toolbar=0,location=0,directories=0,status=0,menuBar=0,scrollBars=1,resizable=1' ); newWindow.focus()"
         ' Opens ProductSetting.aspx in a popup.
         Page.ClientScript.RegisterStartupScript(Me.GetType(), "KEY", script, True)
     End Sub
@@ -592,7 +597,8 @@ Partial Public Class Inventory_Forecast
             getConfigData()
             getForcash(ddlProductDept.SelectedValue)
         Catch ex As Exception
-
+            ' E.g. months with no counted sales: the period is not saved, and the user is told.
+            Page.ClientScript.RegisterStartupScript(Me.GetType(), "KEY", "alert('บันทึกช่วงเวลาไม่สำเร็จ');", True)
         End Try
     End Sub
 

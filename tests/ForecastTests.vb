@@ -19,6 +19,8 @@ Public Class ForecastTests
         Assert.Contains("D:เครื่องดื่ม", groups)
         Assert.Equal({"A01", "A02", "A04", "B01"}, Codes(html))
         Assert.Contains("( 0/0 )", html)
+        ' With no saved period there is nothing to forecast from.
+        Assert.Equal("disabled", Attr(Regex.Match(html, "<input[^>]*btnForecastByCustomer[^>]*>").Value, "disabled"))
     End Sub
     ''' <summary>Saves the period October-November 2026 as the user does, on the page in html.</summary>
     Private Shared Function SavePeriod(ByVal html As String) As String
@@ -52,6 +54,11 @@ Public Class ForecastTests
         Query("DELETE FROM Zenvovex_ProductSetting")
         SavePeriod(html)
         Assert.Equal(0L, Scalar("SELECT COUNT(*) FROM Zenvovex_ConfigEstimateDate"))
+
+        ' A period saved before keeps its average and both figures.
+        Query("INSERT INTO Zenvovex_ConfigEstimateDate(StartDate,EndDate,AvgPerHead,TotalSaleByProduct,CountCustomerByProduct) VALUES('2026-09-01','2026-09-30',250,500,2)")
+        SavePeriod(html)
+        Assert.Equal({"2026-09-01:250.0000:500.0000:2.0000"}, Rows("SELECT CONCAT_WS(':',StartDate,AvgPerHead,TotalSaleByProduct,CountCustomerByProduct) FROM Zenvovex_ConfigEstimateDate"))
     End Sub
 
     <Fact>
@@ -71,8 +78,10 @@ Public Class ForecastTests
     End Sub
 
     <Fact>
-    Public Sub ANonNumericSaleSavesNoForecast()
-        PostBack("Forecast.aspx", SavePeriod(Seed()), "txtEstimateSale", "abc", "btnForcash", "คำนวณจากยอดขาย")
+    Public Sub ANonNumericSaleOrAZeroAverageSavesNoForecast()
+        Dim html As String = SavePeriod(Seed())
+        PostBack("Forecast.aspx", html, "txtEstimateSale", "abc", "btnForcash", "คำนวณจากยอดขาย")
+        PostBack("Forecast.aspx", html, "txtAvgHead", "0", "txtEstimateSale", "40000", "btnForcash", "คำนวณจากยอดขาย")
         Assert.Equal(0L, Scalar("SELECT COUNT(*) FROM Zenvovex_forecast"))
         Assert.Equal(0D, CDec(Scalar("SELECT EstimateSale FROM Zenvovex_ConfigEstimateDate")))
     End Sub
