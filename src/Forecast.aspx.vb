@@ -40,7 +40,6 @@ Partial Public Class Inventory_Forecast
         Dim avgPerHead As Decimal = 0D
         Dim estimateSale As Decimal = 0D
         Dim customer As Decimal = 0D
-        Dim estimateRatio As Decimal
 
         ' A non-numeric average per head is treated as 0. Non-numeric sale or customer input, or an
         ' average of 0 when customers are derived from the sale, ends the run with nothing saved.
@@ -421,7 +420,7 @@ Partial Public Class Inventory_Forecast
     ''' </summary>
     Protected Sub btnSaveProduct_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnSaveProduct.Click
         Dim strSql As String = ""
-        Dim dt As New DataTable, ratio As Decimal = 0D, prodID As Integer = 0, deptID As Integer = 0, rowRecord As Integer = 0, i As Integer
+        Dim ratio As Decimal = 0D, prodID As Integer = 0, deptID As Integer = 0, rowRecord As Integer = 0, i As Integer
         Dim strbuff As New StringBuilder
 
         Try
@@ -466,7 +465,6 @@ Partial Public Class Inventory_Forecast
     Public Sub getForcash(ByVal productDeptId As Integer)
         Dim strSql As String = ""
         Dim dt As New DataTable
-        Dim strbuff As New StringBuilder
         Dim strbuff_body As New StringBuilder
         Dim str_color As String 'สี
         Dim iAllowEditRowData As Integer = 0
