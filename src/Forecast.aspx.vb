@@ -314,19 +314,19 @@ Partial Public Class Inventory_Forecast
         Dim strSql As String = ""
         Dim dt As New DataTable
         Dim avgPerHead As Decimal = 0D
-        Dim custom As Decimal = 0D
+        Dim customerCount As Decimal = 0D
         Dim totalSale As Decimal = 0D
         strSql = "SELECT SUM(od.amount)as TotalAmount FROM ordertransaction ot INNER JOIN orderdetail od ON ot.transactionid=od.transactionid AND ot.computerid=od.ComputerID WHERE ot.SaleDate BETWEEN " & FormatDate(startDate) & " AND  " & FormatDate(endDate) & " AND od.productid IN(SELECT productid FROM Zenvovex_ProductSetting)"
         dt = objDB.List(strSql, objCnn)
 
         If dt.Rows.Count > 0 Then
             If Not IsDBNull(dt.Rows(0)("TotalAmount")) Then
-                custom = CDec(dt.Rows(0)("TotalAmount"))
+                customerCount = CDec(dt.Rows(0)("TotalAmount"))
             Else
-                custom = 0D
+                customerCount = 0D
             End If
         Else
-            custom = 0D
+            customerCount = 0D
         End If
 
         ' Sale total comes from orderdiscountdetail SalePrice, for transactions with status 2
@@ -347,10 +347,10 @@ Partial Public Class Inventory_Forecast
 
         ' Rounded to a whole number, e.g. 90000 over 360 gives 250. With no counted sales this
         ' throws before anything is stored, so the saved period keeps its figures.
-        avgPerHead = CDec(Format(totalSale / custom, "###0"))
+        avgPerHead = CDec(Format(totalSale / customerCount, "###0"))
 
         ' Stored so the label and the ratio step in estimateSaleData can use them later.
-        strSql = "UPDATE Zenvovex_ConfigEstimateDate SET CountCustomerByProduct=" & custom & ",TotalSaleByProduct=" & totalSale & ";"
+        strSql = "UPDATE Zenvovex_ConfigEstimateDate SET CountCustomerByProduct=" & customerCount & ",TotalSaleByProduct=" & totalSale & ";"
         objDB.sqlExecute(strSql, objCnn)
 
 
